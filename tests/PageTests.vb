@@ -34,8 +34,8 @@ Public Class PageTests
 
         Assert.Equal(HttpStatusCode.OK, response.StatusCode)
         Assert.Contains("&nbsp;License Key Mismatch</div>", page)
-        Dim theme = Head(page).IndexOf(ThemeCss())
-        Assert.InRange(theme, Head(page).IndexOf("stylesheet-8000.css"), Head(page).IndexOf("html, body, form"))
+        Dim pageHead = Head(page)
+        Assert.InRange(pageHead.IndexOf(ThemeCss()), pageHead.IndexOf("stylesheet-8000.css"), pageHead.IndexOf("html, body, form"))
         Assert.Contains("PageRequestManager._initialize('RadScriptManager1'", page)
         Assert.Contains("._updateControls([], [], [], 3600);", page)
     End Sub
