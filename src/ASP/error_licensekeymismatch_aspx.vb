@@ -139,22 +139,18 @@ Namespace ASP
             Head1 = head
             head.ID = "Head1"
             Dim iconLink As HtmlLink = BuildIconLink()
-            Dim stylesheetLink As HtmlLink
-            Dim title As HtmlTitle
-            Dim headLiteral As Literal
-            Dim style As LiteralControl
             ' Children render in the order they are added. The CSS that Page_Load puts in litHead
             ' comes after the stylesheet link, and the inline style block comes last. With equal
             ' specificity, later rules win.
             Dim parser As IParserAccessor = head
             parser.AddParsedSubObject(iconLink)
-            stylesheetLink = BuildStylesheetLink()
+            Dim stylesheetLink As HtmlLink = BuildStylesheetLink()
             parser.AddParsedSubObject(stylesheetLink)
-            title = BuildTitle()
+            Dim title As HtmlTitle = BuildTitle()
             parser.AddParsedSubObject(title)
-            headLiteral = BuildLitHead()
+            Dim headLiteral As Literal = BuildLitHead()
             parser.AddParsedSubObject(headLiteral)
-            style = BuildHeadStyle()
+            Dim style As LiteralControl = BuildHeadStyle()
             parser.AddParsedSubObject(style)
             Return head
         End Function
@@ -282,27 +278,21 @@ Namespace ASP
             form1 = form
             form.ID = "form1"
             Dim formStart As LiteralControl = BuildFormStart()
-            Dim manager As RadScriptManager
-            Dim headerStart As LiteralControl
-            Dim logo As HtmlImage
-            Dim headerEnd As LiteralControl
-            Dim errorImage As Image
-            Dim content As LiteralControl
             Dim parser As IParserAccessor = form
             ' The order here is the markup order. The header literals open tags that later
             ' children sit inside, so reordering breaks the nesting.
             parser.AddParsedSubObject(formStart)
-            manager = BuildRadScriptManager1()
+            Dim manager As RadScriptManager = BuildRadScriptManager1()
             parser.AddParsedSubObject(manager)
-            headerStart = BuildHeaderStart()
+            Dim headerStart As LiteralControl = BuildHeaderStart()
             parser.AddParsedSubObject(headerStart)
-            logo = BuildPasswordstateLogo()
+            Dim logo As HtmlImage = BuildPasswordstateLogo()
             parser.AddParsedSubObject(logo)
-            headerEnd = BuildHeaderEnd()
+            Dim headerEnd As LiteralControl = BuildHeaderEnd()
             parser.AddParsedSubObject(headerEnd)
-            errorImage = BuildImage2()
+            Dim errorImage As Image = BuildImage2()
             parser.AddParsedSubObject(errorImage)
-            content = BuildContent()
+            Dim content As LiteralControl = BuildContent()
             parser.AddParsedSubObject(content)
             Return form
         End Function
@@ -321,19 +311,15 @@ Namespace ASP
             ' during the build use it.
             InitializeCulture()
             Dim documentStart As LiteralControl = BuildDocumentStart()
-            Dim head As HtmlHead
-            Dim bodyStart As LiteralControl
-            Dim form As HtmlForm
-            Dim documentEnd As LiteralControl
             Dim parser As IParserAccessor = ctrl
             parser.AddParsedSubObject(documentStart)
-            head = BuildHead1()
+            Dim head As HtmlHead = BuildHead1()
             parser.AddParsedSubObject(head)
-            bodyStart = BuildBodyStart()
+            Dim bodyStart As LiteralControl = BuildBodyStart()
             parser.AddParsedSubObject(bodyStart)
-            form = BuildForm1()
+            Dim form As HtmlForm = BuildForm1()
             parser.AddParsedSubObject(form)
-            documentEnd = BuildDocumentEnd()
+            Dim documentEnd As LiteralControl = BuildDocumentEnd()
             parser.AddParsedSubObject(documentEnd)
         End Sub
 
